@@ -168,7 +168,7 @@ Public Class Form1
         PictureBox1.ImageLocation = AppFolder & "\exttemp\" & strFileName(CheckedListBox1.SelectedIndex)
 
         '画像のリサイズ
-        Dim pg As Image = Image.FromFile(PictureBox1.ImageLocation)
+        Dim pg As Image = Image.FromFile(Path.GetFullPath(PictureBox1.ImageLocation))
         Dim w As Integer = pg.Width
         Dim h As Integer = pg.Height
         Dim w2 As Integer = CheckedListBox1.Left
@@ -234,7 +234,7 @@ Public Class Form1
             ' size.
             PictureBox1.ImageLocation = AppFolder & "\exttemp\" & _
                 strFileName(CheckedListBox1.SelectedIndex)
-            Dim pg As Image = Image.FromFile(PictureBox1.ImageLocation)
+            Dim pg As Image = Image.FromFile(Path.GetFullPath(PictureBox1.ImageLocation))
             Dim w As Integer = pg.Width
             Dim h As Integer = pg.Height
             Dim w2 As Integer = CheckedListBox1.Left
@@ -302,7 +302,7 @@ Public Class Form1
 
             ' Entry names are decoded as Shift_JIS; strFileName(i) has to hold the name in that
             ' same form for the lookup below.
-            Using zip As ZipFile = ZipFile.Read(ZipPath, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using zip As ZipFile = ZipFile.Read(ZipPath, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 For i = 0 To CheckedListBox1.Items.Count - 1
                     If CheckedListBox1.GetItemChecked(i) Then
                         '1つずつ抽出する

@@ -105,7 +105,7 @@ Module Module1
                 Cnt = 0
                 ' Shift_JIS decodes the Japanese entry names. ZipOpen reads with the same encoding
                 ' so the stored names still match.
-                Using zip As ZipFile = ZipFile.Read(URL, System.Text.Encoding.GetEncoding("shift_jis"))
+                Using zip As ZipFile = ZipFile.Read(URL, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                     For Each e As ZipEntry In zip
                         If e.IsDirectory = 0 Then
                             chkPic(e.FileName)
@@ -129,7 +129,7 @@ Module Module1
                 Form1.Timer2.Enabled = False
             End If
         Else
-            Using bZip As ZipFile = ZipFile.Read(URL, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using bZip As ZipFile = ZipFile.Read(URL, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 Dim bzipE As ZipEntry = bZip.Item(FileName)
                 ' The trailing separator keeps a sibling folder such as exttemp2 from passing the
                 ' prefix check.
