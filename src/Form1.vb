@@ -171,6 +171,7 @@ Public Class Form1
         Dim pg As Image = Image.FromFile(Path.GetFullPath(PictureBox1.ImageLocation))
         Dim w As Integer = pg.Width
         Dim h As Integer = pg.Height
+        pg.Dispose()
         Dim w2 As Integer = CheckedListBox1.Left
         Dim h2 As Integer = Me.ClientSize.Height
         ' Fits the image into the area left of the list while keeping its aspect ratio. An 800x600
@@ -237,6 +238,7 @@ Public Class Form1
             Dim pg As Image = Image.FromFile(Path.GetFullPath(PictureBox1.ImageLocation))
             Dim w As Integer = pg.Width
             Dim h As Integer = pg.Height
+            pg.Dispose()
             Dim w2 As Integer = CheckedListBox1.Left
             Dim h2 As Integer = Me.ClientSize.Height
             If (CDbl(w) / CDbl(h)) > (CDbl(w2) / CDbl(h2)) Then

@@ -34,6 +34,8 @@ Module Module1
                 Dim StrPLen As Integer
                 Dim ii As Integer
                 StrPLen = Len(StrPic(ii1))
+                ' A "-" is an unused slot, and a name shorter than the extension cannot end in it.
+                If StrPic(ii1) = "-" Or StrPLen > Len(FileNamePic) Then Continue For
                 strSame = 0
                 For ii = 0 To StrPLen - 1
                     If Asc(Mid(StrPic(ii1), ii + 1, 1)) = Asc(Mid(FileNamePic, Len(FileNamePic) - StrPLen + 1 + ii, 1)) Or

@@ -26,7 +26,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub Drop_ListsThePicturesAndExtractsThemIntoExttemp()
-        Dim zipPath = MakeZip("a.png", "sub/", "sub/画像.JPG", "readme.txt")
+        Dim zipPath = MakeZip("a.png", "sub/", "sub/画像.JPG", "readme.txt", "ab")
         For Each dropped In {New DataObject(DataFormats.FileDrop, New String() {zipPath}), New DataObject(DataFormats.Text, "a")}
             Dim enter As New DragEventArgs(dropped, 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
             Raise(Window(), "OnDragEnter", enter)
