@@ -11,9 +11,8 @@ Public Class Form1
     Private Sub Form1_closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         '終了するときにまだexttempフォルダが残っていたら削除（通常削除されているので、残っているのは特殊）
         If (Directory.Exists(AppFolder & "\exttemp\")) Then
-            Dim d As String = (AppFolder & "\exttemp\")
             Try
-                Directory.Delete(d, True)
+                Directory.Delete(AppFolder & "\exttemp\", True)
             Catch ex As Exception
             End Try
         End If
@@ -176,7 +175,7 @@ Public Class Form1
         Dim h2 As Integer = Me.ClientSize.Height
         ' Fits the image into the area left of the list while keeping its aspect ratio. An 800x600
         ' image in a 480x469 area is the wider one, so it becomes 480x360 with Top 54.
-        If (CDbl(w) / CDbl(h)) > (CDbl(w2) / CDbl(h2)) Then
+        If (w / h) > (w2 / h2) Then
             With PictureBox1
                 .Left = 0
                 .Width = w2
@@ -241,7 +240,7 @@ Public Class Form1
             pg.Dispose()
             Dim w2 As Integer = CheckedListBox1.Left
             Dim h2 As Integer = Me.ClientSize.Height
-            If (CDbl(w) / CDbl(h)) > (CDbl(w2) / CDbl(h2)) Then
+            If (w / h) > (w2 / h2) Then
                 With PictureBox1
                     .Left = 0
                     .Width = w2
